@@ -346,4 +346,28 @@ Public NotInheritable Class ValidatePasswordLengthAttribute
 
     End Function
 End Class
+<AttributeUsage(AttributeTargets.Class, AllowMultiple:=False, Inherited:=True)>
+Public NotInheritable Class PropertiesMustMatchAttribute
+    Inherits ValidationAttribute
+
+    Private Const _defaultErrorMessage As String = "'{0}' and '{1}' do not match."
+
+    Public Sub New(originalProperty As String, confirmProperty As String)
+        MyBase.New(_defaultErrorMessage)
+        Me.OriginalProperty = originalProperty
+        Me.ConfirmProperty = confirmProperty
+    End Sub
+
+    Public ReadOnly Property OriginalProperty As String
+    Public ReadOnly Property ConfirmProperty As String
+
+    Public Overrides Function FormatErrorMessage(name As String) As String
+        Return String.Format(CultureInfo.CurrentUICulture, ErrorMessageString, OriginalProperty, ConfirmProperty)
+    End Function
+
+    Public Overrides Function IsValid(value As Object) As Boolean
+        Dim properties As PropertyDescriptorCollection = TypeDescriptor.GetProperties(value)
+        Return Object.Equals(properties.Find(OriginalProperty, True).GetValue(value), properties.Find(ConfirmProperty, True).GetValue(value))
+    End Function
+End Class
 #End Region
