@@ -1,4 +1,5 @@
 Imports System.ComponentModel.DataAnnotations
+Imports System.Web.Mvc
 Imports System.Web.Security
 Imports Xunit
 
@@ -20,5 +21,31 @@ Public Class RuleTests
     Public Sub ErrorCodeToStringGivesTheStatusTextOrUnknown()
         Assert.Equal("Username already exists. Please enter a different user name.", AccountValidation.ErrorCodeToString(MembershipCreateStatus.DuplicateUserName))
         Assert.StartsWith("An unknown error occurred.", AccountValidation.ErrorCodeToString(MembershipCreateStatus.Success))
+    End Sub
+
+    <Fact>
+    Public Sub WithinDaysPassesOnlyDatesInsideTheWindow()
+        Dim rule As New WithinDaysAttribute With {.PriorDays = -7, .SubsequentDays = 7}
+        Assert.True(rule.IsValid(Date.Now.AddDays(-6)))
+        Assert.False(rule.IsValid(Date.Now.AddDays(-8)))
+        Assert.False(rule.IsValid(Date.Now.AddDays(8)))
+        Assert.False(rule.IsValid(Nothing))
+        Assert.False(rule.IsValid("not a date"))
+    End Sub
+
+    Public Class Booking
+        <WithinDays(PriorDays:=-7, SubsequentDays:=7, ErrorMessage:="Pick a day within a week")>
+        Public Property Day As Date?
+    End Class
+
+    <Fact>
+    Public Sub StartRegistersTheWithinDaysClientRule()
+        Call New MvcApplication().Application_Start()
+        Dim metadata = ModelMetadataProviders.Current.GetMetadataForProperty(Nothing, GetType(Booking), "Day")
+        Dim rule = ModelValidatorProviders.Providers.GetValidators(metadata, New ControllerContext()).SelectMany(Function(v) v.GetClientValidationRules()).Single()
+        Assert.Equal("withindays", rule.ValidationType)
+        Assert.Equal(-7, rule.ValidationParameters("prior"))
+        Assert.Equal(7, rule.ValidationParameters("subsequent"))
+        Assert.Equal("Pick a day within a week", rule.ErrorMessage)
     End Sub
 End Class
