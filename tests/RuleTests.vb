@@ -24,6 +24,24 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub ValidatePasswordLengthTakesTheConfiguredMinimum()
+        Dim rule As New ValidatePasswordLengthAttribute(), minimum = Membership.Provider.MinRequiredPasswordLength
+        Assert.False(rule.IsValid(New String("x"c, minimum - 1)))
+        Assert.True(rule.IsValid(New String("x"c, minimum)))
+        Assert.False(rule.IsValid(Nothing))
+        Assert.Equal($"'New password' must be at least {minimum} characters long.", rule.FormatErrorMessage("New password"))
+    End Sub
+
+    <Fact>
+    Public Sub AccountMembershipServiceRefusesEmptyArguments()
+        Dim service As New AccountMembershipService()
+        Assert.Equal("userName", Assert.Throws(Of ArgumentException)(Function() service.ValidateUser("", "secret1")).ParamName)
+        Assert.Equal("password", Assert.Throws(Of ArgumentException)(Function() service.CreateUser("name", Nothing, "a@b.c")).ParamName)
+        Assert.Equal("email", Assert.Throws(Of ArgumentException)(Function() service.CreateUser("name", "secret1", "")).ParamName)
+        Assert.Equal("newPassword", Assert.Throws(Of ArgumentException)(Function() service.ChangePassword("name", "secret1", "")).ParamName)
+    End Sub
+
+    <Fact>
     Public Sub WithinDaysPassesOnlyDatesInsideTheWindow()
         Dim rule As New WithinDaysAttribute With {.PriorDays = -7, .SubsequentDays = 7}
         Assert.True(rule.IsValid(Date.Now.AddDays(-6)))
