@@ -4,10 +4,11 @@
 set -e
 cd "$(dirname "$0")"
 export PATH="$PWD/stubs:$PATH"
+dotnet build stubs/LinqSqlite
 dotnet build src
 [ -f src/App_Data/MelviBex.db ] || sqlite3 src/App_Data/MelviBex.db < src/App_Data/schema.sql
 fastcgi-mono-server4 --applications=/:"$PWD/src" --socket=tcp:127.0.0.1:9117 &
-nginx -c "$PWD/nginx.conf" &
+nginx -p "$PWD" -c nginx.conf &
 trap 'kill $(jobs -p)' EXIT
 if [ "$1" = test ]; then
     for i in $(seq 60); do curl -s -o /dev/null http://127.0.0.1:8117/ && break; sleep 2; done

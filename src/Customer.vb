@@ -152,6 +152,9 @@ Public Class Customer
 End Class
 
 Public Class CustomerMetaData
+    <ScaffoldColumn(False)> _
+    Public Property CustomerId
+
     ''' <summary>
     ''' This allows at most 25 characters, fewer than the 50 the column holds. The pattern allows
     ''' letters, hyphen, period, apostrophe and space.
