@@ -125,8 +125,7 @@ Public Class LinqSqliteCommand
             Return _inner.CommandText
         End Get
         Set(value As String)
-            value = value.Replace("[dbo].", "")
-            _inner.CommandText = Regex.Replace(value, "\s*SELECT CONVERT\(Int,SCOPE_IDENTITY\(\)\) AS \[value\]", ";SELECT last_insert_rowid()")
+            _inner.CommandText = Regex.Replace(value.Replace("[dbo].", ""), "\s*SELECT CONVERT\(Int,SCOPE_IDENTITY\(\)\) AS \[value\]", ";SELECT last_insert_rowid()")
         End Set
     End Property
 
