@@ -7,9 +7,8 @@ Public Class WithinDaysAttribute
     Public Property PriorDays As Integer
     Public Property SubsequentDays As Integer
 
-    Dim ParmDate As Date
-
     Public Overrides Function IsValid(value As Object) As Boolean
+        Dim ParmDate As Date
         ' A missing value fails, so the attribute also acts as a required check.
         If IsNothing(value) Then Return False
         If Not Date.TryParse(value.ToString(), ParmDate) Then Return False
